@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="samm_controles.controles_busquedaAvanzada" %>
+<asp:TextBox ID="txt_busqueda" runat="server" AutoPostBack="true" CausesValidation="false" Columns="10" /><asp:DropDownList ID="ddl_resultado" runat="server" CausesValidation="false" /><asp:RequiredFieldValidator ID="rfv_resultado" runat="server" ControlToValidate="ddl_resultado" InitialValue="-1" Display="None" Enabled="false" />

@@ -1,0 +1,2 @@
+<%@ Control Language="C#" Inherits="samm_controles.controles_general_fechaAvanzada" %>
+<asp:TextBox ID="txt_fecha" runat="server" Columns="10" MaxLength="10" placeholder="dd/mm/aaaa" /><asp:TextBox ID="txt_hora" runat="server" Columns="5" MaxLength="5" placeholder="hh:mm" /><asp:RequiredFieldValidator ID="rfv_fecha" runat="server" ControlToValidate="txt_fecha" Display="None" Enabled="false" /><asp:RequiredFieldValidator ID="rfv_hora" runat="server" ControlToValidate="txt_hora" Display="None" Enabled="false" />
