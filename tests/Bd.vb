@@ -28,3 +28,18 @@ Public Module Bd
     End Function
 
 End Module
+
+Public Module Datos
+    ''' <summary>
+    ''' An event of its own for a test, with one status row; an end of Nothing leaves it open.
+    ''' </summary>
+    Public Function f_int_evento(ByVal p_int_idEquipo As Integer, ByVal p_str_evento As String, ByVal p_dat_inicio As Date, ByVal p_dat_fin As Date?, Optional ByVal p_str_codigo As String = "") As Integer
+        Dim l_int_id As Integer = f_obj_valor("insert into dis_evento (codigo, evento, fechaHoraInicio_ff, duracion_hh, id_equipo, id_motivoEvento, id_usuario, id_estadoEquipo, id_estadoEvento) values (@p0, @p1, @p2, @p3, @p4, 1, 1, 1, 1); select last_insert_id()", p_str_codigo, p_str_evento, p_dat_inicio, If(p_dat_fin, #1/1/1900#), p_int_idEquipo)
+        f_obj_valor("insert into dis_evento_estadoEvento (id_evento, id_estadoEvento, fechaHoraRegistro_fh, evento_estadoEvento) values (@p0, 1, @p1, 'registrado')", l_int_id, p_dat_inicio)
+        Return l_int_id
+    End Function
+
+    Public Sub s_lectura(ByVal p_int_idEquipo As Integer, ByVal p_dat_fecha As Date, ByVal p_dbl_horometro As Double)
+        f_obj_valor("insert into equ_trazabilidad (id_equipo, fecha_ff, horometro, id_tipoTrazabilidad) values (@p0, @p1, @p2, 3)", p_int_idEquipo, p_dat_fecha, p_dbl_horometro)
+    End Sub
+End Module

@@ -8,7 +8,11 @@ Public Class Navegador
     Public a_str_html As String
 
     Public Function f_str_abrir(Optional ByVal p_str_query As String = "") As String
-        a_str_accion = a_str_url & p_str_query
+        Return f_str_abrir_url(a_str_url & p_str_query)
+    End Function
+
+    Public Function f_str_abrir_url(ByVal p_str_url As String) As String
+        a_str_accion = p_str_url
         a_str_html = a_cli.GetStringAsync(a_str_accion).Result
         Return a_str_html
     End Function

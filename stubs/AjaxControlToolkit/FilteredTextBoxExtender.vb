@@ -25,11 +25,16 @@ Namespace Global.AjaxControlToolkit
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
-            Dim l_ctl As Control = NamingContainer.FindControl(TargetControlID)
-            If l_ctl Is Nothing OrElse Not l_ctl.Visible Then Return
-            Dim l_str_validos As String = IIf((FilterType And FilterTypes.Numbers) <> 0, "0123456789", "") & IIf((FilterType And FilterTypes.Custom) <> 0, ValidChars, "")
             ScriptManager.RegisterStartupScript(Me, GetType(FilteredTextBoxExtender), "", "function ftb_filtrar(t,v){if(t)t.addEventListener('input',function(){var s='';for(var i=0;i<t.value.length;i++)if(v.indexOf(t.value.charAt(i))>=0)s+=t.value.charAt(i);if(s!=t.value)t.value=s;});}", True)
-            ScriptManager.RegisterStartupScript(Me, GetType(FilteredTextBoxExtender), "f" & ClientID, "ftb_filtrar(document.getElementById('" & l_ctl.ClientID & "'),'" & HttpUtility.JavaScriptStringEncode(l_str_validos) & "');", True)
+        End Sub
+
+        ''' <summary>
+        ''' Rendered beside its text box, so a box that is not rendered (a hidden grid column) gets no filter.
+        ''' </summary>
+        Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+            Dim l_ctl As Control = NamingContainer.FindControl(TargetControlID)
+            Dim l_str_validos As String = IIf((FilterType And FilterTypes.Numbers) <> 0, "0123456789", "") & IIf((FilterType And FilterTypes.Custom) <> 0, ValidChars, "")
+            writer.Write("<script>window.addEventListener('load',function(){ftb_filtrar(document.getElementById('" & l_ctl.ClientID & "'),'" & HttpUtility.JavaScriptStringEncode(l_str_validos) & "');});</script>")
         End Sub
 
     End Class
