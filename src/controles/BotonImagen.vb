@@ -14,6 +14,15 @@ Namespace Global.controles
             If AlternateText = "" Then AlternateText = a_str_imagen
         End Sub
 
+        ''' <summary>
+        ''' The image's own submit posts the form; Mono's click script would post it a second time.
+        ''' </summary>
+        Protected Overrides Function GetPostBackOptions() As PostBackOptions
+            Dim l_pbo As PostBackOptions = MyBase.GetPostBackOptions()
+            l_pbo.ClientSubmit = False
+            Return l_pbo
+        End Function
+
     End Class
 
 End Namespace

@@ -17,6 +17,7 @@
 <body>
 <form id="aspnetForm" runat="server">
 <asp:ScriptManager ID="ScriptManager1" runat="server" />
+<asp:UpdatePanel ID="upd_pagina" runat="server"><ContentTemplate>
 <samm:popup ID="pop" runat="server" />
 <samm:popup ID="popInterno" runat="server" />
 <samm:bocadillo ID="bocadillo1" runat="server" />
@@ -145,6 +146,7 @@
 <asp:Label ID="lbl_mensaje" runat="server" CssClass="err" /><br />
 <cc:BotonImagen ID="imbGuardar" runat="server" ImageUrl="~/imagenes/guardar.png" AlternateText="Guardar" ToolTip="Guardar" ValidationGroup="evento" />
 </asp:Panel>
+</ContentTemplate></asp:UpdatePanel>
 </form>
 </body>
 </html>
