@@ -1,5 +1,3 @@
-Imports MySqlConnector
-
 ''' <summary>
 ''' The test database: reads and writes rows, with values as parameters @p0, @p1, ...
 ''' </summary>

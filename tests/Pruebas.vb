@@ -159,6 +159,8 @@ Public Class PruebasTrabajos
         l_nav.f_str_enviar("imbGuardar!", "chb_guardarEvento", Nothing, "pop_turnos1$grd_turnos$ctl03$txt_horometro", "320")
         Assert.Equal(320.0, f_obj_valor("select horometro from equ_trazabilidad where id_equipo=@p0 and id_tipoTrazabilidad=3 and fecha_ff=@p1", l_int_equipo, a_dat_dia.AddHours(14)))
         Assert.Equal(0L, f_obj_valor("select count(*) from dis_evento where id_equipo=@p0", l_int_equipo))
+        Assert.Contains("Horómetro inválido: 320", l_nav.f_str_enviar("imbGuardar!", "chb_guardarEvento", Nothing, "pop_turnos1$grd_turnos$ctl04$txt_horometro", "90"))
+        Assert.Equal(1L, f_obj_valor("select count(*) from equ_trazabilidad where id_equipo=@p0", l_int_equipo))
     End Sub
 
     <Fact>

@@ -1,7 +1,3 @@
-Imports MySqlConnector
-Imports System.Reflection
-Imports System.Text.RegularExpressions
-
 Namespace Global.capadatos.samm_datos
 
     ''' <summary>
