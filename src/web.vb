@@ -39,8 +39,13 @@ Public Module web
         Return HttpContext.Current.Request.ApplicationPath.TrimEnd("/")
     End Function
 
+    ''' <summary>
+    ''' One ResourceManager per resource file, kept for the life of the site: the page reads dozens of texts a request.
+    ''' </summary>
+    Private ReadOnly a_dic_recursos As New System.Collections.Concurrent.ConcurrentDictionary(Of String, System.Resources.ResourceManager)
+
     Public Function f_str_textoDesdeArchivoRecurso(ByVal p_str_archivo As String, ByVal p_str_clave As String) As String
-        Dim l_str_texto As String = New System.Resources.ResourceManager("Resources." & p_str_archivo, GetType(web).Assembly).GetString(p_str_clave)
+        Dim l_str_texto As String = a_dic_recursos.GetOrAdd(p_str_archivo, Function(l_str_archivo) New System.Resources.ResourceManager("Resources." & l_str_archivo, GetType(web).Assembly)).GetString(p_str_clave)
         Return IIf(l_str_texto Is Nothing, p_str_clave, l_str_texto)
     End Function
 
