@@ -25,16 +25,17 @@ Namespace Global.AjaxControlToolkit
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
-            ScriptManager.RegisterStartupScript(Me, GetType(FilteredTextBoxExtender), "", "function ftb_filtrar(t,v){if(t)t.addEventListener('input',function(){var s='';for(var i=0;i<t.value.length;i++)if(v.indexOf(t.value.charAt(i))>=0)s+=t.value.charAt(i);if(s!=t.value)t.value=s;});}", True)
+            ScriptManager.RegisterStartupScript(Me, GetType(FilteredTextBoxExtender), "ftb_filtrar", "function ftb_filtrar(t,v){if(t)t.addEventListener('input',function(){var s='';for(var i=0;i<t.value.length;i++)if(v.indexOf(t.value.charAt(i))>=0)s+=t.value.charAt(i);if(s!=t.value)t.value=s;});}", True)
         End Sub
 
         ''' <summary>
-        ''' Rendered beside its text box, so a box that is not rendered (a hidden grid column) gets no filter.
+        ''' Registered while its text box renders, in full and partial postbacks, so a box that is not rendered (a hidden grid
+        ''' column) gets no filter. Keys are not empty: Mono leaves scripts with an empty key out of partial postbacks.
         ''' </summary>
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             Dim l_ctl As Control = NamingContainer.FindControl(TargetControlID)
             Dim l_str_validos As String = IIf((FilterType And FilterTypes.Numbers) <> 0, "0123456789", "") & IIf((FilterType And FilterTypes.Custom) <> 0, ValidChars, "")
-            writer.Write("<script>window.addEventListener('load',function(){ftb_filtrar(document.getElementById('" & l_ctl.ClientID & "'),'" & HttpUtility.JavaScriptStringEncode(l_str_validos) & "');});</script>")
+            ScriptManager.RegisterStartupScript(Me, GetType(FilteredTextBoxExtender), ClientID, "ftb_filtrar(document.getElementById('" & l_ctl.ClientID & "'),'" & HttpUtility.JavaScriptStringEncode(l_str_validos) & "');", True)
         End Sub
 
     End Class
