@@ -1,5 +1,5 @@
 ''' <summary>
-''' Vista de impresión de un registro (tablas equ_equipo y dis_evento): cada campo como etiqueta y valor.
+''' Print view of one record (tables equ_equipo and dis_evento): each field as label and value.
 ''' </summary>
 Public Class forms_imprimir
     Inherits Page

@@ -1,5 +1,5 @@
-// Funciones de cliente de forms/dis/evento_.aspx.
-// Raíz del sitio, tomada de la ruta de este archivo (<sitio>/js/Disponible/evento.js).
+// Client functions of forms/dis/evento_.aspx.
+// Site root, taken from this file's path (<site>/js/Disponible/evento.js).
 var g_str_sitio = (document.currentScript && document.currentScript.src) ? document.currentScript.src.replace(/\/js\/Disponible\/evento\.js.*$/i, '') : '../..';
 
 function f_elm(p_id) { return document.getElementById(p_id); }
@@ -9,7 +9,7 @@ function f_int_minutos(p_str_hora) {
     return l_arr ? parseInt(l_arr[1], 10) * 60 + parseInt(l_arr[2], 10) : null;
 }
 
-// "dd/MM/yyyy" + "HH:mm" a Date (null si la fecha no es válida).
+// "dd/MM/yyyy" + "HH:mm" to a Date (null for an invalid date).
 function f_dat_fecha(p_str_fecha, p_str_hora) {
     var l_arr = /(\d{1,2})\/(\d{1,2})\/(\d{4})/.exec(p_str_fecha || '');
     if (!l_arr) return null;
@@ -21,15 +21,15 @@ function f_str_dos(p_int) { return (p_int < 10 ? '0' : '') + p_int; }
 function f_str_fecha(p_dat) { return f_str_dos(p_dat.getDate()) + '/' + f_str_dos(p_dat.getMonth() + 1) + '/' + p_dat.getFullYear(); }
 function f_str_hora(p_int_min) { return f_str_dos(Math.floor(p_int_min / 60)) + ':' + f_str_dos(p_int_min % 60); }
 
-// La fecha y hora del estatus de un evento nuevo siguen al día elegido y la hora de inicio.
+// A new event's status date and hour follow the chosen day and the start hour.
 function asignarHora(idFechaEstado, idHoraEstado, idFecha, idHoraInicio) {
     var l_fec = f_elm(idFechaEstado), l_hor = f_elm(idHoraEstado);
     if (l_fec && f_elm(idFecha)) l_fec.value = f_elm(idFecha).value;
     if (l_hor && f_elm(idHoraInicio)) l_hor.value = f_elm(idHoraInicio).value;
 }
 
-// idSugeridos: "anterior (fecha)-lectura (fecha)-..." (anterior "-" si no hay; lecturas del día, la más reciente primero).
-// Con el horómetro vacío, pone la última lectura del día hasta la hora dada, o si no la anterior.
+// idSugeridos: "previous (date)-reading (date)-..." (previous "-" if none; the day's readings, newest first).
+// With the reading empty, puts the day's last reading up to the given hour, else the previous.
 function sugerirHorometro(hora, idHorometro, idSugeridos) {
     var l_txt = f_elm(idHorometro), l_hdd = f_elm(idSugeridos), l_int_min = f_int_minutos(hora);
     if (!l_txt || !l_hdd || l_txt.value != '' || l_int_min == null) return;
@@ -46,7 +46,7 @@ function f_dat_inicio(idFecha, idHoraInicio) {
     return f_dat_fecha(f_elm(idFecha) ? f_elm(idFecha).value : '', f_elm(idHoraInicio) ? f_elm(idHoraInicio).value : '');
 }
 
-// Fin = día elegido + hora de inicio + días + horas:minutos de duración.
+// End = chosen day + start hour + duration days + hours:minutes.
 function calcularFechaFinDesdeDuracion(idFecha, idHoraInicio, idDias, idHorasDuracion, idFechaFin, idHoraFin) {
     var l_dat = f_dat_inicio(idFecha, idHoraInicio);
     if (!l_dat) return;
@@ -57,7 +57,7 @@ function calcularFechaFinDesdeDuracion(idFecha, idHoraInicio, idDias, idHorasDur
     if (f_elm(idHoraFin)) f_elm(idHoraFin).value = f_str_hora(l_dat.getHours() * 60 + l_dat.getMinutes());
 }
 
-// Duración (días + horas:minutos) = fin - (día elegido + hora de inicio). Sin fecha fin se toma el día elegido.
+// Duration (days + hours:minutes) = end - (chosen day + start hour). With no end date, the chosen day is used.
 function calcularDuracionDesdeFechaFin(idFecha, idHoraInicio, idDias, idHorasDuracion, idFechaFin, idHoraFin) {
     var l_dat = f_dat_inicio(idFecha, idHoraInicio);
     var l_fec = f_elm(idFechaFin), l_hor = f_elm(idHoraFin);
@@ -76,7 +76,7 @@ function buscarFoco(form, id) {
     try { if (l_elm && !l_elm.disabled && l_elm.offsetParent != null) l_elm.focus(); } catch (e) { }
 }
 
-// Deja pasar sólo dígitos, el separador (si decimales, una vez) y el signo (si negativos, al inicio).
+// Allows only digits, the separator (if decimals, once) and the sign (if negatives, at the start).
 function pulsaNumero(event, id, decimales, negativos, separador) {
     var e = event || window.event, l_int = e.charCode !== undefined ? e.charCode : e.keyCode;
     if (!l_int || l_int < 32 || e.ctrlKey || e.metaKey || e.altKey) return true;
@@ -91,7 +91,7 @@ function pulsaNumero(event, id, decimales, negativos, separador) {
     return false;
 }
 
-// Abre la vista de impresión del registro en una ventana nueva.
+// Opens the record's print view in a new window.
 function popup_ventanaNuevo(tabla, modo, ancho, alto, parametros) {
     window.open(g_str_sitio + '/forms/imprimir.aspx?tabla=' + encodeURIComponent(tabla) + '&modo=' + encodeURIComponent(modo) + (parametros || ''),
         '_blank', 'width=' + (ancho || 800) + ',height=' + (alto || 600) + ',scrollbars=yes,resizable=yes');
