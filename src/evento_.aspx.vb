@@ -1427,6 +1427,7 @@ Public Class forms_dis_evento
             CType(grd_eventosAbiertos.HeaderRow.FindControl("lbl_horaEventoAbierto"), Label).Text = web.f_str_textoDesdeArchivoRecurso("res_etiquetas_dis", "fechaHoraFin")
             CType(grd_eventosAbiertos.HeaderRow.FindControl("lbl_horaInicioEventoAbierto"), Label).Text = web.f_str_textoDesdeArchivoRecurso("res_etiquetas_dis", "fechaInicio")
             lbl_estadoEquipoEventosAbiertos.Text = web.f_str_textoDesdeArchivoRecurso("res_metadata", "equ_estadoequipo_estadoequipo")
+            lbl_estadoEquipoEventosAbiertos.Visible = True
             bus_estadoEquipoEventosAbiertos.Visible = True
 
             bus_estadoEquipoEventosAbiertos.ValorSeleccionado = l_obj_equipo.a_int_id_estadoEquipo
