@@ -204,14 +204,14 @@ Public Class forms_dis_evento
     ''' motive-dependent fields and the rental rule.
     ''' </summary>
     Protected Sub bus_equipo_seleccionar(ByVal sender As Object, ByVal e As System.EventArgs) Handles bus_equipo.seleccionar
-        Dim l_dbl_idEquipo As Integer = bus_equipo.ValorSeleccionado
-        imbGuardar.Enabled = Not (l_dbl_idEquipo <= 0)
+        Dim l_int_idEquipo As Integer = bus_equipo.ValorSeleccionado
+        imbGuardar.Enabled = Not (l_int_idEquipo <= 0)
 
         pop_turnos1.s_limpiarControles()
-        bti_nuevo.Enabled = Not (l_dbl_idEquipo <= 0)
-        bti_imprimir.Enabled = Not (l_dbl_idEquipo <= 0)
-        If l_dbl_idEquipo > 0 Then
-            bti_imprimir.OnClientClick = "javascript: popup_ventanaNuevo('equ_equipo','imp',null,null,'&id=" & l_dbl_idEquipo & "');return false;"
+        bti_nuevo.Enabled = Not (l_int_idEquipo <= 0)
+        bti_imprimir.Enabled = Not (l_int_idEquipo <= 0)
+        If l_int_idEquipo > 0 Then
+            bti_imprimir.OnClientClick = "javascript: popup_ventanaNuevo('equ_equipo','imp',null,null,'&id=" & l_int_idEquipo & "');return false;"
             s_establecerToolTipEnCalendario()
             s_enlazarGrillaEventosAbiertos()
         Else
@@ -274,11 +274,11 @@ Public Class forms_dis_evento
                                     ' given and compared as Double, so min 0 and max 50 accept 0
                                     ' through 50.
                                     If Not l_obj_obraCatalogo.a_dbl_valorMinimo = 0 Or Not l_obj_obraCatalogo.a_dbl_valorMaximo = 0 Then
-                                        Dim l_rngV_rnv As RangeValidator = e.Row.FindControl("rnv_cantidad")
-                                        l_rngV_rnv.MinimumValue = l_obj_obraCatalogo.a_dbl_valorMinimo
-                                        l_rngV_rnv.MaximumValue = l_obj_obraCatalogo.a_dbl_valorMaximo
-                                        l_rngV_rnv.Type = ValidationDataType.Double
-                                        l_rngV_rnv = Nothing
+                                        Dim l_rnv_cantidad As RangeValidator = e.Row.FindControl("rnv_cantidad")
+                                        l_rnv_cantidad.MinimumValue = l_obj_obraCatalogo.a_dbl_valorMinimo
+                                        l_rnv_cantidad.MaximumValue = l_obj_obraCatalogo.a_dbl_valorMaximo
+                                        l_rnv_cantidad.Type = ValidationDataType.Double
+                                        l_rnv_cantidad = Nothing
                                     Else
                                         Dim l_rnv_cantidad As RangeValidator = e.Row.FindControl("rnv_cantidad")
                                         l_rnv_cantidad.Enabled = False
@@ -295,11 +295,11 @@ Public Class forms_dis_evento
                     Dim l_txt_cantidad As TextBox = e.Row.FindControl("txt_cantidad")
                     l_txt_cantidad.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,true,false,'" & Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
                     If Not l_obj_obraCatalogo.a_dbl_valorMinimo = 0 Or Not l_obj_obraCatalogo.a_dbl_valorMaximo = 0 Then
-                        Dim l_rngV_rnv As RangeValidator = e.Row.FindControl("rnv_cantidad")
-                        l_rngV_rnv.MinimumValue = l_obj_obraCatalogo.a_dbl_valorMinimo
-                        l_rngV_rnv.MaximumValue = l_obj_obraCatalogo.a_dbl_valorMaximo
-                        l_rngV_rnv.Type = ValidationDataType.Double
-                        l_rngV_rnv = Nothing
+                        Dim l_rnv_cantidad As RangeValidator = e.Row.FindControl("rnv_cantidad")
+                        l_rnv_cantidad.MinimumValue = l_obj_obraCatalogo.a_dbl_valorMinimo
+                        l_rnv_cantidad.MaximumValue = l_obj_obraCatalogo.a_dbl_valorMaximo
+                        l_rnv_cantidad.Type = ValidationDataType.Double
+                        l_rnv_cantidad = Nothing
                     Else
                         Dim l_rnv_cantidad As RangeValidator = e.Row.FindControl("rnv_cantidad")
                         l_rnv_cantidad.Enabled = False
@@ -706,7 +706,7 @@ Public Class forms_dis_evento
                             ' Runs only when the activity list is non-empty. In VB a string
                             ' compared with Nothing also equals "", so both tests agree. Each
                             ' activity is saved with quantity 1.
-                            If Not bus_actividades.ValorSeleccionado = "" = True And Not bus_actividades.ValorSeleccionado = Nothing Then
+                            If Not bus_actividades.ValorSeleccionado = "" And Not bus_actividades.ValorSeleccionado = Nothing Then
                                 l_str_erroresValidacion = Produccion.f_str_guardarEventoCatalogo(bus_actividades.ValorSeleccionado, a_int_idRegistroSeleccionado, 1.0, web.f_str_licencia(True), web.f_str_empresaActual(dis_evento_catalogo.constantes.nombreTabla), web.f_int_usuarioActual)
                             End If
                         Else
@@ -856,7 +856,7 @@ Public Class forms_dis_evento
 
                 fec_duracion.FechaSeleccionada = l_dat_duracionFin
                 txt_duracion_dia.Text = l_int_dia
-                lbl_totalHoras.Text = "(" & l_dbl_horasTotales & IIf(l_int_minutosTotales > 0, "," & Math.Round(Double.Parse(l_int_minutosTotales / 60), 2).ToString().Replace("0,", ""), "") & " Hrs)"
+                lbl_totalHoras.Text = "(" & l_dbl_horasTotales & IIf(l_int_minutosTotales > 0, "," & Math.Round(l_int_minutosTotales / 60, 2).ToString().Replace("0,", ""), "") & " Hrs)"
             ElseIf l_obj_evento.a_dat_duracion_hh = #1900-01-01# Then
 
                 Dim l_dat_duracionFin As Date = New Date(fec_fechaHoraInicio_ff.FechaSeleccionada.Year, fec_fechaHoraInicio_ff.FechaSeleccionada.Month, fec_fechaHoraInicio_ff.FechaSeleccionada.Day)
@@ -874,7 +874,7 @@ Public Class forms_dis_evento
                 txt_duracion_dia.Text = l_int_dia
 
                 fec_fechaHoraFin_ff.FechaSeleccionada = Nothing
-                lbl_totalHoras.Text = "(" & l_dbl_horasTotales & IIf(l_int_minutosTotales > 0, "," & Math.Round(Double.Parse(l_int_minutosTotales / 60), 2).ToString().Replace("0,", ""), "") & " Hrs)"
+                lbl_totalHoras.Text = "(" & l_dbl_horasTotales & IIf(l_int_minutosTotales > 0, "," & Math.Round(l_int_minutosTotales / 60, 2).ToString().Replace("0,", ""), "") & " Hrs)"
 
             End If
 
@@ -900,9 +900,9 @@ Public Class forms_dis_evento
 
             End If
 
-            Dim dbl_horometroEvento As Double = Produccion.f_dbl_horometroEvento(l_obj_evento.a_int_id, web.f_str_empresaActual(equ_trazabilidad.constantes.nombreTabla))
+            Dim l_dbl_horometroEvento As Double = Produccion.f_dbl_horometroEvento(l_obj_evento.a_int_id, web.f_str_empresaActual(equ_trazabilidad.constantes.nombreTabla))
             ' "{0:F}" shows two decimals in the current culture.
-            txt_horometro.Text = String.Format("{0:F}", dbl_horometroEvento)
+            txt_horometro.Text = String.Format("{0:F}", l_dbl_horometroEvento)
             txt_notas.Text = l_obj_evento.a_str_notas
             bus_equipo.ValorSeleccionado = l_obj_evento.a_int_id_equipo
             bus_equipo.a_str_texto = ""
@@ -1036,7 +1036,7 @@ Public Class forms_dis_evento
                 l_obj_catalogo.a_bol_equipoAuxiliar = CType(l_grd_registro.FindControl("chb"), CheckBox).Checked
                 l_obj_catalogo.a_str_observaciones = CType(l_grd_registro.FindControl("txt_observaciones"), TextBox).Text
                 l_obj_catalogo.f_strActualizar(Nothing)
-            ElseIf CInt(l_int_idRegistro) > -1 Then
+            ElseIf l_int_idRegistro > -1 Then
                 Dim l_obj_catalogo As New dis_evento_catalogo(web.f_int_usuarioActual)
                 l_obj_catalogo.a_dbl_cantidad = l_dbl_cantidad
                 l_obj_catalogo.a_dbl_valorUnitario = l_dbl_valorUnitario
@@ -1395,15 +1395,14 @@ Public Class forms_dis_evento
     ''' table it is given, and adding the column twice raises an error, so it expects a fresh table.
     ''' </summary>
     Private Function f_dtt_estiloGrilla(ByVal p_dtt_fechas As DataTable) As DataTable
-        Dim l_dtt As DataTable = p_dtt_fechas
-        l_dtt.Columns.Add("estilo", GetType(Integer))
+        p_dtt_fechas.Columns.Add("estilo", GetType(Integer))
 
-        For Each l_drw_fila As DataRow In l_dtt.Rows
+        For Each l_drw_fila As DataRow In p_dtt_fechas.Rows
             l_drw_fila.Item("estilo") = web.enu_coloresCalendario.evento
             l_drw_fila.Item("fecha") = CDate(l_drw_fila.Item("fecha")).Date
         Next
 
-        Return l_dtt
+        Return p_dtt_fechas
     End Function
 
     Private Sub s_enlazarGrillaEventosAbiertos()
@@ -1450,9 +1449,8 @@ Public Class forms_dis_evento
         For Each l_grd_fila As GridViewRow In grd_eventosAbiertos.Rows
             Dim l_fec_fechaHoraFinEventoAbierto As samm_controles.controles_general_fechaAvanzada = l_grd_fila.FindControl("fec_fechaHoraFinEventoAbierto")
 
-            ' Rows whose picker holds 1900-01-01 or Date.MinValue (#12:00:00 AM#) are left
-            ' untouched.
-            If l_fec_fechaHoraFinEventoAbierto.FechaSeleccionada <> #1/1/1900# And l_fec_fechaHoraFinEventoAbierto.FechaSeleccionada <> #12:00:00 AM# Then
+            ' Rows whose picker holds 1900-01-01 or Date.MinValue are left untouched.
+            If l_fec_fechaHoraFinEventoAbierto.FechaSeleccionada <> #1/1/1900# And l_fec_fechaHoraFinEventoAbierto.FechaSeleccionada <> Date.MinValue Then
 
                 Dim l_lbl_idEvento As Label = l_grd_fila.FindControl("lbl_idEventoAbierto")
                 Dim l_lbl_fechaInicioEvento As Label = l_grd_fila.FindControl("lbl_fechaInicioEventoAbierto")
