@@ -1,9 +1,9 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One test for each job of the page, driven as a browser drives it, on rows each test writes for itself.
+''' One test for each thing the page does, driven as a browser drives it, on rows each test writes for itself.
 ''' </summary>
-Public Class PruebasTrabajos
+Public Class PruebasPagina
     Public Shared ReadOnly a_dat_dia As Date = #3/10/2026#
     Public Const a_str_dia As String = "10/03/2026"
 

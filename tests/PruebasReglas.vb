@@ -1,11 +1,11 @@
 ''' <summary>
-''' The rules the jobs rest on: the refusals of the save, the shift day and the rental.
+''' The rules behind the page: the refusals of the save, the shift day and the rental.
 ''' </summary>
 Public Class PruebasReglas
-    Private ReadOnly a_dat_dia As Date = PruebasTrabajos.a_dat_dia
+    Private ReadOnly a_dat_dia As Date = PruebasPagina.a_dat_dia
 
     Private Function f_str_guardar(ByVal p_int_equipo As Integer, ParamArray p_arr_cambios() As String) As String
-        Return PruebasTrabajos.f_nav_equipo(p_int_equipo).f_str_enviar("imbGuardar!", PruebasTrabajos.f_arr_evento(p_arr_cambios.Concat({"txt_motivoEvento", "Evento nuevo"}).ToArray))
+        Return PruebasPagina.f_nav_equipo(p_int_equipo).f_str_enviar("imbGuardar!", PruebasPagina.f_arr_evento(p_arr_cambios.Concat({"txt_motivoEvento", "Evento nuevo"}).ToArray))
     End Function
 
     Private Function f_int_eventosNuevos(ByVal p_int_equipo As Integer) As Long
@@ -62,9 +62,9 @@ Public Class PruebasReglas
     <Fact>
     Public Sub alquilerVigenteHaceOpcionales()
         Dim l_int_equipo As Integer = f_int_equipo(False)
-        Assert.Matches("id=""lbl_sistema"" class=""lblobligatorio""", PruebasTrabajos.f_nav_equipo(l_int_equipo).a_str_html)
+        Assert.Matches("id=""lbl_sistema"" class=""lblobligatorio""", PruebasPagina.f_nav_equipo(l_int_equipo).a_str_html)
         f_obj_valor("insert into doc_Alquiler (id_equipo, fechaInicio, fechaFin) values (@p0, curdate() - interval 1 day, curdate() + interval 1 day)", l_int_equipo)
-        Dim l_str_html As String = PruebasTrabajos.f_nav_equipo(l_int_equipo).a_str_html
+        Dim l_str_html As String = PruebasPagina.f_nav_equipo(l_int_equipo).a_str_html
         Assert.Matches("id=""lbl_sistema"" class=""lbl""", l_str_html)
         Assert.Matches("id=""lbl_id_motivoEvento"" class=""lbl""", l_str_html)
         Assert.Matches("id=""lbl_estadoEvento"" class=""lbl""", l_str_html)
