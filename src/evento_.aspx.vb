@@ -1239,16 +1239,16 @@ Public Class forms_dis_evento
     Protected Sub grd_evento_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grd_evento.RowDataBound
 
         If e.Row.RowType = DataControlRowType.DataRow Then
-            Dim bti_eliminar As BotonImagen
-            bti_eliminar = e.Row.FindControl("bti_eliminar")
-            bti_eliminar.OnClientClick = "if(!confirm('" & Resources.res_mensajes.confirmarEliminacion & "'))return false;"
+            Dim l_bti_eliminar As BotonImagen
+            l_bti_eliminar = e.Row.FindControl("bti_eliminar")
+            l_bti_eliminar.OnClientClick = "if(!confirm('" & Resources.res_mensajes.confirmarEliminacion & "'))return false;"
 
-            Dim l_lbl_observaciones As Label
-            l_lbl_observaciones = e.Row.FindControl("lbl_notas")
+            Dim l_lbl_notas As Label
+            l_lbl_notas = e.Row.FindControl("lbl_notas")
 
-            If l_lbl_observaciones.Text.Length > 40 Then
-                l_lbl_observaciones.ToolTip = l_lbl_observaciones.Text
-                l_lbl_observaciones.Text = Left(l_lbl_observaciones.Text, 40)
+            If l_lbl_notas.Text.Length > 40 Then
+                l_lbl_notas.ToolTip = l_lbl_notas.Text
+                l_lbl_notas.Text = Left(l_lbl_notas.Text, 40)
             End If
 
             ' A click on a cell stores its index in hdd_numCol before the row's click runs. This
@@ -1302,8 +1302,8 @@ Public Class forms_dis_evento
     ''' </summary>
     Private Function f_bol_tieneOT() As Boolean
         Try
-            Dim manejaOT As System.Configuration.AppSettingsReader = New System.Configuration.AppSettingsReader()
-            Dim l_bol_conOT As Boolean = manejaOT.GetValue("conOt", GetType(System.String))
+            Dim l_obj_configuracion As System.Configuration.AppSettingsReader = New System.Configuration.AppSettingsReader()
+            Dim l_bol_conOT As Boolean = l_obj_configuracion.GetValue("conOt", GetType(System.String))
             Return l_bol_conOT
         Catch
             Return True
